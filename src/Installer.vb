@@ -292,7 +292,7 @@ Public Class Installer
             If File.Exists("C:\temp\Shaam.ico") Then
                 File.Delete(citrixClientFileName)
             End If
-            My.Resources.ShaamIco.Save(memStream)
+            My.Resources.TelveraIco.Save(memStream)
             Dim bytes() As Byte = memStream.ToArray
             Using fs As New BinaryWriter(New FileStream("C:\temp\Shaam.ico", FileMode.Create))
                 fs.Write(bytes)
@@ -490,14 +490,13 @@ Public Class Installer
     End Function
 
     ''' <summary>
-    ''' Returns False only when reg.exe cannot be started. Its exit code is not read. The path is
-    ''' passed unquoted, so it must not contain spaces.
+    ''' Returns False only when reg.exe cannot be started. Its exit code is not read.
     ''' </summary>
     Private Function LoadRegFile(ByVal RegFile As String) As Boolean
         Try
             Using LoadReg As Process = New Process
                 LoadReg.StartInfo.FileName = "reg.exe"
-                LoadReg.StartInfo.Arguments = " import " + RegFile
+                LoadReg.StartInfo.Arguments = " import """ + RegFile + """"
                 LoadReg.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 LoadReg.Start()
                 LoadReg.WaitForExit()

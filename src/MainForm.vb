@@ -1,0 +1,3 @@
+Public Class MainForm
+
+End Class
