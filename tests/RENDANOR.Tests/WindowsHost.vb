@@ -22,9 +22,16 @@ Friend Class WindowsHost
         Return folder
     End Function
 
-    ''' <summary>Starts the start command, in its own process group, through an optional wrapper.</summary>
-    Public Function Start(Optional arguments As String = "", Optional wrapper As String = "") As Process
-        Dim info As New ProcessStartInfo("setsid", wrapper + " bash " + Path.Combine(Project, "stubs", "start.sh") + " " + arguments) With {.UseShellExecute = False}
+    ''' <summary>
+    ''' Starts the start command in its own process group; with a hosts file, under a mount
+    ''' namespace whose /etc/hosts is that file, so that no name goes out to DNS.
+    ''' </summary>
+    Public Function Start(Optional arguments As String = "", Optional hostsFile As String = Nothing) As Process
+        Dim command As String = "bash " + Path.Combine(Project, "stubs", "start.sh") + " " + arguments
+        If hostsFile IsNot Nothing Then
+            command = "unshare -m sh -c ""mount --bind " + hostsFile + " /etc/hosts && exec " + command + """"
+        End If
+        Dim info As New ProcessStartInfo("setsid", command) With {.UseShellExecute = False}
         info.EnvironmentVariables("HOME") = Home
         info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Home, "registry")
         Dim run As Process = Process.Start(info)
