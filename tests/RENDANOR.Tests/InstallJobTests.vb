@@ -1,6 +1,6 @@
 Public Class InstallJobTests
     Private Const UninstallKey As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall\CitrixWorkspace"
-    Private Const ChromeExe As String = "C:\Program Files\Google\Chrome\Application\chrome.exe"
+    Friend Const ChromeExe As String = "C:\Program Files\Google\Chrome\Application\chrome.exe"
 
     ''' <summary>Writes Chrome's preferences where the program reads them.</summary>
     Private Shared Function WritePreferences(host As WindowsHost, text As String) As String

@@ -5,7 +5,7 @@
 Friend Class WindowsHost
     Implements IDisposable
 
-    Public Shared ReadOnly Project As String = FindProject()
+    Private Shared ReadOnly Project As String = FindProject()
     Public ReadOnly Home As String = Path.Combine(Path.GetTempPath(), "rendanor-" + Guid.NewGuid().ToString("N"))
     Public ReadOnly DriveC As String = Path.Combine(Home, "drive_c")
     Private ReadOnly runs As New List(Of Process)
@@ -63,7 +63,7 @@ Friend Class WindowsHost
     End Function
 
     ''' <summary>A value as Mono's registry stores it, or Nothing.</summary>
-    Public Function RegistryValue(hive As String, key As String, name As String) As String
+    Private Function RegistryValue(hive As String, key As String, name As String) As String
         Dim values As String = Path.Combine(hive, key.ToLower().Replace("\", "/"), "values.xml")
         If Not File.Exists(values) Then Return Nothing
         Return XDocument.Load(values).Root.Elements("value").FirstOrDefault(Function(v) v.@name = name)?.Value
