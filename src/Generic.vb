@@ -25,9 +25,9 @@ Friend Module Generic
     Public Sub AddSite(address As String)
         ' StringSplitOptions.None keeps empty parts, so "a..b" counts as three segments.
         Dim segments = address.Split(New String() {"."}, StringSplitOptions.None)
-        ' Any address with exactly four dot-separated parts takes the Ranges path, even if it is
-        ' not numeric. Two or three parts take the Domains path.
-        If segments.Length = 4 Then
+        ' Only an IP address of four parts takes the Ranges path. Other names take the Domains
+        ' path, which supports two or three parts.
+        If segments.Length = 4 AndAlso Net.IPAddress.TryParse(address, Nothing) Then
             AddIpAddress(segments)
         Else
             AddDomainName(segments)
@@ -46,6 +46,7 @@ Friend Module Generic
         key.SetValue(ALL_PROTOCOL, TRUSTED_SITE_CODE, RegistryValueKind.DWord)
         ' GetRangeKey compares this value on later runs to find the slot again.
         key.SetValue(RANGE_ADDRESS, CObj(ipAddress), RegistryValueKind.String)
+        key.Close()
     End Sub
 
     ''' <summary>
@@ -66,6 +67,7 @@ Friend Module Generic
                 If Convert.ToString(subKey_1_range) = ipAddress Then
                     Return subKey_1
                 End If
+                subKey_1.Close()
             End If
         Next
 
@@ -97,6 +99,7 @@ Friend Module Generic
         Dim subDomainName = segmentList(0) + "." + segmentList(1)
         Dim subDomainRegistryKey = GetOrCreateSubKey(currentUserKey, DOMAINS_KEY, subDomainName)
         SetDomainNameValue(subDomainRegistryKey)
+        subDomainRegistryKey.Close()
     End Sub
 
     ''' <summary>
@@ -108,7 +111,7 @@ Friend Module Generic
 
         ' Ensure to Three-Segment sub keys are exist
         Dim toptSubDomainName = segmentList(1) + "." + segmentList(2)
-        GetOrCreateSubKey(currentUserKey, DOMAINS_KEY, toptSubDomainName)
+        GetOrCreateSubKey(currentUserKey, DOMAINS_KEY, toptSubDomainName).Close()
 
         Dim subDomainName = segmentList(0)
 
@@ -118,6 +121,7 @@ Friend Module Generic
                 subDomainName)
 
         SetDomainNameValue(subDomainRegistryKey)
+        subDomainRegistryKey.Close()
     End Sub
 
     ''' <summary>
@@ -168,7 +172,9 @@ Module RegistryKeyExtension
         If parentKey Is Nothing Then
             Throw New Exception("BUG : parent key " + parentString + " is not exist.")
         End If
-        Return parentKey.CreateSubKey(subString)
+        Dim key = parentKey.CreateSubKey(subString)
+        parentKey.Close()
+        Return key
     End Function
 End Module
 
@@ -219,20 +225,16 @@ Module Hosts
         Dim currentHostPath As String = hostLocation
         'Urls are auto converted to lower case. Linq statement is case sensitive.
         url = url.ToLower()
-        ' The replace path saves the array returned by ReadAllLines, so every line starting with
-        ' "#" is dropped from the file whenever an existing entry is rewritten.
         If Not String.IsNullOrWhiteSpace(currentHostPath) Then
 
-            'Put the Hosts file in an array
-            Dim hostContent As String() = ReadAllLines()
+            'Put the whole Hosts file in an array, comments included, as it is saved back whole
+            Dim hostContent As String() = File.ReadAllLines(currentHostPath)
 
-            'Use a LINQ statement to check if the url exists- If not the IndexOf return 0, found on 1, IndexOf - 1
-            Dim ix As Integer = hostContent.Where(Function(line) line.ToLower().Contains(url)).Select(Function(line) Array.IndexOf(hostContent, line)).FirstOrDefault()
+            'Use a LINQ statement to find the first line, comments excluded, with the url- If not found -1
+            Dim ix As Integer = hostContent.Where(Function(line) Not line.StartsWith("#") AndAlso line.ToLower().Contains(url)).Select(Function(line) Array.IndexOf(hostContent, line)).DefaultIfEmpty(-1).First()
 
-            'If less than 1 (not found in LINQ above) then append, otherwise set line
-            If ix < 1 Then
-                ' FirstOrDefault gives 0 when no line contains the url, so a match on the first
-                ' kept line is handled the same as no match and the entry is appended.
+            'If less than 0 (not found in LINQ above) then append, otherwise set line
+            If ix < 0 Then
                 HostAppendLine(newIp, url, comment)
             Else
                 'Set the proper Array value to include comment (if any) ip, url and updated comment

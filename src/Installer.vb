@@ -81,10 +81,11 @@ Public Class Installer
 
 
         ' DeployFile and GetResource derive the resource name from this file name. Renaming the
-        ' path changes which resource is written and compared.
-        Dim citrixClientFileName As String = "c:\temp\CitrixWorkspaceFullInstaller.exe"
-        Dim userSettingsFile As String = "C:\Temp\current_user_citrix_settings.reg"
-        Dim prereqPassed As Boolean = True
+        ' path changes which resource is written and compared. Files are deployed to the user's own
+        ' Temp folder, where no other user can swap them before they run.
+        Dim citrixClientFileName As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Temp\CitrixWorkspaceFullInstaller.exe"
+        Dim userSettingsFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Temp\current_user_citrix_settings.reg"
+        Dim prereqPassed As Boolean = False
 
         'check prereq
         AppendColoredLine("checking prerequisites", Color.Green)
@@ -98,7 +99,7 @@ Public Class Installer
         Dim commandoptions As String = "/silent /noreboot /forceinstall selfservicemode=false /ALLOWADDSTORE=N /autoupdatecheck=manual /autoupdatestream=ltsr enableceip=false addlocal=receiverinside,ica_client,desktopviewer,webhelper,browserengine /exclude ""EndpointAnalysis"" /includeSSON ENABLE_BCR=Yes"
 
 
-        If Not OSName.Contains("7") Or Not OSName.Contains("8") Then
+        If Not OSName.Contains("7") And Not OSName.Contains("8") Then
             prereqPassed = True
             AppendColoredLine(OSName + " - OK", Color.Green)
         End If
@@ -106,7 +107,7 @@ Public Class Installer
         If Not prereqPassed = True Then
             'Prerequisite check failed, exiting
             AppendColoredLine("Prerequisite check failed, exiting", Color.Red)
-            Clipboard.SetText("Failed to deploy CITRIX")
+            Invoke(Sub() Clipboard.SetText("Failed to deploy CITRIX"))
             ShowMessageBox("Prerequisite check failed exiting" & vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Me.Close()
             Exit Sub
@@ -120,7 +121,7 @@ Public Class Installer
         Else
             AppendColoredLine("Free space: " & freeSpace & " GB in Drive C:", Color.Red)
             AppendColoredLine("Prerequisite check failed, exiting", Color.Red)
-            Clipboard.SetText("Failed to deploy CITRIX: Free space in C drive is less than 2GB")
+            Invoke(Sub() Clipboard.SetText("Failed to deploy CITRIX: Free space in C drive is less than 2GB"))
             ShowMessageBox("Prerequisite failed exiting" + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Me.Close()
             Exit Sub
@@ -147,7 +148,7 @@ Public Class Installer
 
         If citrixFile.Length <> citrixRes.Length Then
             AppendColoredLine("Failed to deploy CITRIX", Color.Red)
-            Clipboard.SetText("Failed to deploy CITRIX: File integrity check failed")
+            Invoke(Sub() Clipboard.SetText("Failed to deploy CITRIX: File integrity check failed"))
             ShowMessageBox("Failed to deploy CITRIX" + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Me.Close()
             Exit Sub
@@ -173,7 +174,7 @@ Public Class Installer
         Catch ex As Exception
             AppendColoredLine("Failed to Install Client", Color.Red)
             AppendColoredLine(ex.Message, Color.Red)
-            Clipboard.SetText(ex.Message)
+            Invoke(Sub() Clipboard.SetText(ex.Message))
             ShowMessageBox("Failed to install client" & vbCrLf & ex.Message & vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Me.Close()
             Exit Sub
@@ -216,7 +217,7 @@ Public Class Installer
 
         If Not iscitrixInstalled Then
             AppendColoredLine("Could not verify installation, please contact your admin to check installation logs", Color.Red)
-            Clipboard.SetText("Could not verify installation, please contact your admin to check installation logs")
+            Invoke(Sub() Clipboard.SetText("Could not verify installation, please contact your admin to check installation logs"))
             ShowMessageBox("Could not verify installation, please contact your admin to check installation logs" + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Me.Close()
             Exit Sub
@@ -254,7 +255,8 @@ Public Class Installer
                         Dim newChromeDownload As String = chromeDownload
                         ' An existing list without "ica" gets "ica:" put in front of its value,
                         ' for example "pdf" becomes "ica:pdf". With no list at all, the key is
-                        ' inserted straight after the opening brace.
+                        ' inserted straight after the opening brace, with a comma when other keys
+                        ' follow it.
                         If chromeDownload.Contains("extensions_to_open") Then
                             If Not chromeDownload.Contains("ica") Then
                                 newChromeDownload = Replace(newChromeDownload, """extensions_to_open"":""", """extensions_to_open"":""ica:", 1)
@@ -262,7 +264,7 @@ Public Class Installer
                                 AppendColoredLine("ica already defined", Color.Green)
                             End If
                         Else
-                            newChromeDownload = Replace(newChromeDownload, """download"":{", """download"":{""extensions_to_open"":""ica""")
+                            newChromeDownload = Replace(newChromeDownload, """download"":{", """download"":{""extensions_to_open"":""ica""" + If(chromeDownload.EndsWith("{"), "", ","))
                         End If
                         ' This is a whole-text replace, so every occurrence of the original block
                         ' is swapped.
@@ -280,7 +282,7 @@ Public Class Installer
         Catch ex As Exception
             AppendColoredLine("Failed to set chrome Preference", Color.Red)
             AppendColoredLine(ex.Message, Color.Red)
-            Clipboard.SetText("Failed to set chrome Preference" + vbCrLf + ex.Message)
+            Invoke(Sub() Clipboard.SetText("Failed to set chrome Preference" + vbCrLf + ex.Message))
 
         End Try
 
@@ -290,7 +292,7 @@ Public Class Installer
         ' installer exits.
         Using memStream As New MemoryStream
             If File.Exists("C:\temp\Shaam.ico") Then
-                File.Delete(citrixClientFileName)
+                File.Delete("C:\temp\Shaam.ico")
             End If
             My.Resources.TelveraIco.Save(memStream)
             Dim bytes() As Byte = memStream.ToArray
@@ -306,11 +308,12 @@ Public Class Installer
                 chromeLocation = "C:\Program Files (x86)\Google\Chrome\Application"
             ElseIf File.Exists("C:\Program Files\Google\Chrome\Application\chrome.exe") Then
                 chromeLocation = "C:\Program Files\Google\Chrome\Application"
-            ElseIf File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Local\Google\Chrome\Application\chrome.exe") Then
-                chromeLocation = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Local\Google\Chrome\Application\"
+            ElseIf File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Google\Chrome\Application\chrome.exe") Then
+                chromeLocation = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Google\Chrome\Application"
             Else
                 AppendColoredLine("Failed to set chrome Shortcut Chrome Not Exist", Color.Red)
                 ShowMessageBox("Failed to set chrome Shortcut" + vbCrLf + "Chrome Not Exist" + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
+                Exit Try
             End If
             Dim targetPath As String = chromeLocation + "\chrome.exe"
             ' Late-bound COM call. The shortcut lands on the current user's desktop as SHAAM.lnk.
@@ -328,7 +331,7 @@ Public Class Installer
         Catch ex As Exception
             AppendColoredLine("Failed to set chrome Shortcut", Color.Red)
             AppendColoredLine(ex.Message, Color.Red)
-            Clipboard.SetText("Failed to set chrome Shortcut" + vbCrLf + ex.Message)
+            Invoke(Sub() Clipboard.SetText("Failed to set chrome Shortcut" + vbCrLf + ex.Message))
             ShowMessageBox("Failed to set chrome Shortcut" + vbCrLf + ex.Message + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Exit Sub
         End Try
@@ -379,14 +382,14 @@ Public Class Installer
         ' Exact, case-sensitive match against each argument.
         Dim fixHosts As Boolean = Enumerable.Contains(Environment.GetCommandLineArgs(), fixHostFlag)
 
-        Dim localMacineSettingsFile As String = "C:\Temp\local_machine_citrix_settings.reg"
+        Dim localMacineSettingsFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Temp\local_machine_citrix_settings.reg"
         If fixHosts Then
             AppendColoredLine("Fixing hosts file", Color.Gray)
             ' With fixInvalid True, mismatching hosts are rewritten in HOSTS. False comes back
             ' only when resolution fails with some other error.
             If Not CheckDNS(targetHosts, True) Then
                 MsgBox("Some hosts could not be fixed, please contact an admin for help, error copied to clipboard")
-                Clipboard.SetText("Some hosts could not be fixed, please contact an admin for help")
+                Invoke(Sub() Clipboard.SetText("Some hosts could not be fixed, please contact an admin for help"))
                 AppendColoredLine("Some hosts could not be fixed, please contact an admin for help", Color.Gray)
             End If
         End If
@@ -461,7 +464,7 @@ Public Class Installer
             Dim errorMessage As String = "Deployment of " + ShortFileName + " Failed"
             AppendColoredLine(errorMessage, Color.Red)
             AppendColoredLine(ex.Message, Color.Red)
-            Clipboard.SetText(errorMessage & vbCrLf & ex.Message)
+            Invoke(Sub() Clipboard.SetText(errorMessage & vbCrLf & ex.Message))
             MsgBox(errorMessage & vbCrLf & ex.Message + vbCrLf + "Error was copied to Clipboard", vbCritical, "Installer")
             Return (False)
         End Try
@@ -490,7 +493,7 @@ Public Class Installer
     End Function
 
     ''' <summary>
-    ''' Returns False only when reg.exe cannot be started. Its exit code is not read.
+    ''' Returns False when reg.exe cannot be started or reports an error in its exit code.
     ''' </summary>
     Private Function LoadRegFile(ByVal RegFile As String) As Boolean
         Try
@@ -500,6 +503,7 @@ Public Class Installer
                 LoadReg.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 LoadReg.Start()
                 LoadReg.WaitForExit()
+                If LoadReg.ExitCode <> 0 Then Return (False)
             End Using
 
         Catch ex As Exception
@@ -627,9 +631,9 @@ Public Class Installer
     End Function
 
     ''' <summary>
-    ''' Returns True when a client at or above ctxVersion is still installed. Equal versions count
-    ''' too, so an existing install of the same version is removed first when forceUninstall is
-    ''' True.
+    ''' Returns True when a client at or above ctxVersion is still installed, also when its
+    ''' uninstall cannot be started. Equal versions count too, so an existing install of the same
+    ''' version is removed first when forceUninstall is True.
     ''' </summary>
     Private Function CheckNewerVersion(ctxVersion As String, appPATH As String, forceUninstall As Boolean)
 
@@ -687,7 +691,7 @@ Public Class Installer
                                     Catch ex As Exception
                                         AppendColoredLine("Could not uninstall newer version, exiting...", Color.Red)
                                         Thread.Sleep(2000)
-                                        Return False
+                                        Return True
                                     End Try
                                     ' Delete the Receiver icon that remains after uninstall
                                     If File.Exists(receiverIcon) Then

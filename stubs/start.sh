@@ -5,8 +5,9 @@
 #    names (no MONO_IOMAP) and becomes the current folder, with reg.exe (stubs/reg) in it;
 #  - an empty HOSTS file, C:\Windows\System32\drivers\etc\hosts, unless there is one;
 #  - the Uninstall key in the registry ($MONO_REGISTRY_PATH when set);
-#  - the link /temp/CitrixWorkspaceFullInstaller.exe, through which Mono starts the installer
-#    that the program writes to c:\temp;
+#  - the link Temp/CitrixWorkspaceFullInstaller.exe in the user's local application data folder,
+#    through which Mono starts the installer that the program writes to the literal name
+#    Temp\CitrixWorkspaceFullInstaller.exe beside it;
 #  - the program runs through a copy of mono-sgen named RENDANOR, so that its elevated copy
 #    counts two instances, as on Windows.
 # Root stands for the elevated user: the script refuses any other.
@@ -19,7 +20,8 @@ root=$(cd "$(dirname "$0")/.." && pwd)
 exe="$root/src/bin/Debug/net48/RENDANOR.exe"
 [ -f "$exe" ] || dotnet build "$root/src" -nologo -v q >&2
 drive_c="$HOME/drive_c"
-mkdir -p "$drive_c" "$HOME/Desktop" /temp
+data="${XDG_DATA_HOME:-$HOME/.local/share}"
+mkdir -p "$drive_c" "$HOME/Desktop" "$data/Temp"
 cd "$drive_c"
 cp "$root/stubs/reg/bin/reg.exe" reg.exe
 hosts='C:\Windows\System32\drivers\etc\hosts'
@@ -28,6 +30,6 @@ printf '%s\n\n%s\n' 'Windows Registry Editor Version 5.00' \
     '[HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall]' > uninstall.reg
 mono reg.exe import uninstall.reg
 rm uninstall.reg
-ln -sfn "$drive_c/c:\\temp\\CitrixWorkspaceFullInstaller.exe" /temp/CitrixWorkspaceFullInstaller.exe
+ln -sfn "$data\\Temp\\CitrixWorkspaceFullInstaller.exe" "$data/Temp/CitrixWorkspaceFullInstaller.exe"
 cmp -s /usr/bin/mono-sgen RENDANOR || cp /usr/bin/mono-sgen RENDANOR
 exec ./RENDANOR "$exe" "$@"

@@ -43,9 +43,15 @@ Public Class FixHostsTests
     End Function
 
     <Fact>
-    Public Sub HostOnALaterLineIsReplacedInPlace()
-        Dim text As String = ReplaceShaam("127.0.0.1 localhost" + vbCrLf + "127.0.0.9 shaam.taxes.gov.il" + vbCrLf + "127.0.0.8 other" + vbCrLf)
-        Assert.Equal({"127.0.0.1 localhost", Shaam, "127.0.0.8 other"}, text.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+    Public Sub HostOnALaterLineIsReplacedInPlaceAndCommentsStay()
+        Dim text As String = ReplaceShaam("# hosts" + vbCrLf + "127.0.0.1 localhost" + vbCrLf + "127.0.0.9 shaam.taxes.gov.il" + vbCrLf + "127.0.0.8 other" + vbCrLf)
+        Assert.Equal({"# hosts", "127.0.0.1 localhost", Shaam, "127.0.0.8 other"}, text.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+    End Sub
+
+    <Fact>
+    Public Sub HostOnTheFirstLineIsReplacedInPlace()
+        Dim text As String = ReplaceShaam("127.0.0.9 shaam.taxes.gov.il" + vbCrLf + "127.0.0.1 localhost" + vbCrLf)
+        Assert.Equal({Shaam, "127.0.0.1 localhost"}, text.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
     <Fact>

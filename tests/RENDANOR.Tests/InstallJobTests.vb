@@ -30,15 +30,45 @@ Public Class InstallJobTests
             Assert.Equal(Date.Today.ToString("yyyyMMdd"), host.LocalMachine(UninstallKey, "InstallDate"))
             Assert.Equal("manual", host.CurrentUser("Software\Citrix\Receiver", "AutoUpdateCheck"))
             Assert.Equal("LTSR", host.LocalMachine("SOFTWARE\Wow6432Node\Citrix\Receiver", "AutoUpdateStream"))
-            Assert.False(File.Exists(Path.Combine(host.DriveC, "c:\temp\CitrixWorkspaceFullInstaller.exe")))
-            Assert.False(File.Exists(Path.Combine(host.DriveC, "C:\Temp\current_user_citrix_settings.reg")))
-            Assert.False(File.Exists(Path.Combine(host.DriveC, "C:\Temp\local_machine_citrix_settings.reg")))
+            ' The installer ran from the user's own Temp folder, and every deployed file is gone.
+            Dim installer As String = Path.Combine(host.Home, ".local", "share\Temp\CitrixWorkspaceFullInstaller.exe")
+            Assert.Equal("""" + installer + """ /uninstall", host.LocalMachine(UninstallKey, "UninstallString"))
+            Assert.False(File.Exists(installer))
+            Assert.False(File.Exists(Path.Combine(host.Home, ".local", "share\Temp\current_user_citrix_settings.reg")))
+            Assert.False(File.Exists(Path.Combine(host.Home, ".local", "share\Temp\local_machine_citrix_settings.reg")))
             Assert.Contains("""extensions_to_open"":""ica:pdf""", File.ReadAllText(preferences))
             Assert.True(File.Exists(Path.Combine(host.DriveC, "C:\temp\Shaam.ico")))
             Dim shortcut As String() = File.ReadAllLines(Path.Combine(host.Home, "Desktop\SHAAM.lnk"))
             Assert.Contains("TargetPath=" + ChromeExe, shortcut)
             Assert.Contains("Arguments=https://shaam.taxes.gov.il/myz/pages/homepage.aspx", shortcut)
             Assert.Contains("IconLocation=C:\temp\Shaam.ico", shortcut)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PerUserChromeGetsTheShortcutAndAnIcaListBesideOtherDownloadKeys()
+        Using host As New WindowsHost()
+            Dim preferences As String = WritePreferences(host, "{""download"":{""prompt_for_download"":false}}")
+            Dim chrome As String = Path.Combine(host.Home, ".local", "share\Google\Chrome\Application")
+            File.WriteAllText(chrome + "\chrome.exe", "")
+            Install(host, 1)
+
+            Assert.Equal("{""download"":{""extensions_to_open"":""ica"",""prompt_for_download"":false}}", File.ReadAllText(preferences))
+            Assert.Contains("TargetPath=" + chrome + "\chrome.exe", File.ReadAllLines(Path.Combine(host.Home, "Desktop\SHAAM.lnk")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnInstalledClientThatCannotBeUninstalledStopsTheRun()
+        Using host As New WindowsHost()
+            Dim key As String = Path.Combine(host.Home, "registry", "LocalMachine", UninstallKey.ToLower().Replace("\", "/"))
+            Directory.CreateDirectory(key)
+            File.WriteAllText(Path.Combine(key, "values.xml"), "<values><value name=""DisplayName"" type=""string"">Citrix Workspace 2507</value>" +
+                "<value name=""VersionMajor"" type=""int"">25</value><value name=""VersionMinor"" type=""int"">7</value>" +
+                "<value name=""InstallDate"" type=""string"">20250101</value><value name=""UninstallString"" type=""string"">""C:\Citrix\setup.exe"" /uninstall</value></values>")
+            Assert.True(host.Start().WaitForExit(60000), "the program did not close")
+
+            Assert.Equal("20250101", host.LocalMachine(UninstallKey, "InstallDate"))
         End Using
     End Sub
 
