@@ -5,9 +5,9 @@
 #    names (no MONO_IOMAP) and becomes the current folder, with reg.exe (stubs/reg) in it;
 #  - an empty HOSTS file, C:\Windows\System32\drivers\etc\hosts, unless there is one;
 #  - the Uninstall key in the registry ($MONO_REGISTRY_PATH when set);
-#  - the link Temp/CitrixWorkspaceFullInstaller.exe in the user's local application data folder,
-#    through which Mono starts the installer that the program writes to the literal name
-#    Temp\CitrixWorkspaceFullInstaller.exe beside it;
+#  - the link Temp/CitrixWorkspaceFullInstaller.exe in the user's local application data folder
+#    ($HOME/.local/share), through which Mono starts the installer that the program writes to
+#    the literal file name share\Temp\CitrixWorkspaceFullInstaller.exe in $HOME/.local;
 #  - the program runs through a copy of mono-sgen named RENDANOR, so that its elevated copy
 #    counts two instances, as on Windows.
 # Root stands for the elevated user: the script refuses any other.
