@@ -45,7 +45,7 @@ Friend Module Generic
         ' The "*" value covers every protocol, and 2 is the Trusted sites zone.
         key.SetValue(ALL_PROTOCOL, TRUSTED_SITE_CODE, RegistryValueKind.DWord)
         ' GetRangeKey compares this value on later runs to find the slot again.
-        key.SetValue(RANGE_ADDRESS, CObj(ipAddress), RegistryValueKind.String)
+        key.SetValue(RANGE_ADDRESS, ipAddress, RegistryValueKind.String)
         key.Close()
     End Sub
 
@@ -58,16 +58,16 @@ Friend Module Generic
         Dim currentUserKey = Registry.CurrentUser
 
         For index As Integer = 1 To Int32.MaxValue - 1
-            Dim subKey_1 = GetOrCreateSubKey(currentUserKey, RANGES_KEY, "Range" & index.ToString())
-            Dim subKey_1_range = subKey_1.GetValue(RANGE_ADDRESS)
+            Dim rangeKey = GetOrCreateSubKey(currentUserKey, RANGES_KEY, "Range" & index.ToString())
+            Dim rangeAddress = rangeKey.GetValue(RANGE_ADDRESS)
 
-            If subKey_1_range Is Nothing Then
-                Return subKey_1
+            If rangeAddress Is Nothing Then
+                Return rangeKey
             Else
-                If Convert.ToString(subKey_1_range) = ipAddress Then
-                    Return subKey_1
+                If Convert.ToString(rangeAddress) = ipAddress Then
+                    Return rangeKey
                 End If
-                subKey_1.Close()
+                rangeKey.Close()
             End If
         Next
 
@@ -110,14 +110,14 @@ Friend Module Generic
         Dim currentUserKey = Registry.CurrentUser
 
         ' Ensure to Three-Segment sub keys are exist
-        Dim toptSubDomainName = segmentList(1) + "." + segmentList(2)
-        GetOrCreateSubKey(currentUserKey, DOMAINS_KEY, toptSubDomainName).Close()
+        Dim topSubDomainName = segmentList(1) + "." + segmentList(2)
+        GetOrCreateSubKey(currentUserKey, DOMAINS_KEY, topSubDomainName).Close()
 
         Dim subDomainName = segmentList(0)
 
         Dim subDomainRegistryKey =
             GetOrCreateSubKey(currentUserKey,
-                "Software\Microsoft\Windows\CurrentVersion\Internet Settings\ZoneMap\Domains\" + toptSubDomainName,
+                "Software\Microsoft\Windows\CurrentVersion\Internet Settings\ZoneMap\Domains\" + topSubDomainName,
                 subDomainName)
 
         SetDomainNameValue(subDomainRegistryKey)
