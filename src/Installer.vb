@@ -69,8 +69,7 @@ Public Class Installer
 
     Private Sub Installer_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Appends the assembly version to the designer title.
-        Dim title As String = Me.Text + " Ver " + My.Application.Info.Version.ToString
-        Me.Text = title
+        Me.Text = Me.Text + " Ver " + My.Application.Info.Version.ToString
     End Sub
 
     Private Sub rtbInstall_TextChanged(sender As Object, e As EventArgs) Handles rtbInstall.TextChanged
@@ -89,7 +88,7 @@ Public Class Installer
 
         'check prereq
         AppendColoredLine("checking prerequisites", Color.Green)
-        Dim OSName As String = My.Computer.Info.OSFullName.ToString
+        Dim OSName As String = My.Computer.Info.OSFullName
         ' Must use the same major-plus-two-digit-minor form that is rebuilt from the registry, or
         ' the checks below never match.
         Dim CTXVersion As String = "2507"
@@ -269,7 +268,7 @@ Public Class Installer
                         ' This is a whole-text replace, so every occurrence of the original block
                         ' is swapped.
                         chromeText = Replace(chromeText, chromeDownload, newChromeDownload)
-                        File.WriteAllText(chromepref, chromeText.ToString)
+                        File.WriteAllText(chromepref, chromeText)
                     Else
                         AppendColoredLine("Could not find download settings for chrome, skipping...", Color.Red)
                     End If
@@ -295,9 +294,8 @@ Public Class Installer
                 File.Delete("C:\temp\Shaam.ico")
             End If
             My.Resources.TelveraIco.Save(memStream)
-            Dim bytes() As Byte = memStream.ToArray
             Using fs As New BinaryWriter(New FileStream("C:\temp\Shaam.ico", FileMode.Create))
-                fs.Write(bytes)
+                fs.Write(memStream.ToArray)
             End Using
         End Using
 
@@ -382,7 +380,7 @@ Public Class Installer
         ' Exact, case-sensitive match against each argument.
         Dim fixHosts As Boolean = Enumerable.Contains(Environment.GetCommandLineArgs(), fixHostFlag)
 
-        Dim localMacineSettingsFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Temp\local_machine_citrix_settings.reg"
+        Dim localMachineSettingsFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Temp\local_machine_citrix_settings.reg"
         If fixHosts Then
             AppendColoredLine("Fixing hosts file", Color.Gray)
             ' With fixInvalid True, mismatching hosts are rewritten in HOSTS. False comes back
@@ -395,15 +393,15 @@ Public Class Installer
         End If
 
         Try
-            DeployFile(localMacineSettingsFile)
+            DeployFile(localMachineSettingsFile)
 
-            If LoadRegFile(localMacineSettingsFile) Then
+            If LoadRegFile(localMachineSettingsFile) Then
                 AppendColoredLine("Successfully deployed LOCAL_MACHINE registry settings", Color.Green)
             Else
                 AppendColoredLine("Could not deploy LOCAL_MACHINE registry settings", Color.Red)
             End If
 
-            ClearFile(localMacineSettingsFile)
+            ClearFile(localMachineSettingsFile)
         Catch ex As Exception
             AppendColoredLine("Could not deploy LOCAL_MACHINE registry settings | ERROR: " + ex.Message, Color.Red)
         End Try
@@ -673,14 +671,14 @@ Public Class Installer
                                     ' Split UninstallString at its last quote. For example,
                                     ' "C:\x\setup.exe" /uninstall gives FileName "C:\x\setup.exe"
                                     ' with quotes kept and Arguments " /silent /uninstall".
-                                    Dim uninstallFirstQuote As Int16 = uninstallString.LastIndexOf("""")
-                                    Dim uninstallPath As String = uninstallString.Substring(0, uninstallFirstQuote) + """"
+                                    Dim uninstallLastQuote As Int16 = uninstallString.LastIndexOf("""")
+                                    Dim uninstallPath As String = uninstallString.Substring(0, uninstallLastQuote) + """"
                                     Dim receiverIcon As String = FileIO.SpecialDirectories.Desktop + "\Receiver.ico"
 
                                     Try
                                         Using myprocess As Process = New Process
                                             myprocess.StartInfo.FileName = uninstallPath
-                                            myprocess.StartInfo.Arguments = " /silent" + uninstallString.Substring(uninstallFirstQuote + 1)
+                                            myprocess.StartInfo.Arguments = " /silent" + uninstallString.Substring(uninstallLastQuote + 1)
                                             myprocess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                                             myprocess.StartInfo.CreateNoWindow = True
                                             myprocess.Start()
