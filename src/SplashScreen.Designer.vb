@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class MainForm
+Partial Class SplashScreen
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -35,12 +35,12 @@ Partial Class MainForm
         Me.pbSplash.TabIndex = 0
         Me.pbSplash.TabStop = False
         '
-        'MainForm
+        'SplashScreen
         '
         Me.ClientSize = New System.Drawing.Size(400, 240)
         Me.Controls.Add(Me.pbSplash)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
-        Me.Name = "MainForm"
+        Me.Name = "SplashScreen"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         CType(Me.pbSplash, System.ComponentModel.ISupportInitialize).EndInit()

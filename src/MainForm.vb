@@ -1,3 +1,0 @@
-Public Class MainForm
-
-End Class
